@@ -503,7 +503,10 @@ Namespace ElcomEKasa
         ''' <param name="SumaPlatby">Definuje sumu ktorou sa bude uzatvárať doklad.</param>
         ''' <param name="SposobPlatby">Definuje spôsob platby pri uzatváraní dokladu.</param>
         Public Function ParagonUzatvorit(ByVal Hlavicka As String, ByVal Pata As String, ByVal Predavac As String, ByVal SumaPlatby As Decimal, ByVal SposobPlatby As String) As String
-            Return Nothing
+            Me.Hlavicka = Hlavicka
+            Me.Pata = Pata
+            Me.Predavac = Predavac
+            Return Me.ID
         End Function
 
 
@@ -573,7 +576,7 @@ Namespace ElcomEKasa
             Dim ID_Paragon As String = ""
             ' prečítanie súboru do reťazca
             Try
-                PrecitajCSV = My.Computer.FileSystem.ReadAllText(FileInfo.FullName, System.Text.Encoding.Default)
+                PrecitajCSV = My.Computer.FileSystem.ReadAllText(FileInfo.FullName, System.Text.Encoding.GetEncoding(1250))
             Catch ex As Exception
                 ErrCitaj = True
             End Try
