@@ -1,0 +1,103 @@
+''' <summary>
+''' Každý test dostane novú tlačiareň (zástupca v stubs/), vlastný priečinok DATA a vlastný papier.
+''' Okná správ zatvára časovač a počíta ich v Hlasky.
+''' </summary>
+Public MustInherit Class TlaciarenZaklad
+    Implements IDisposable
+
+    <Runtime.InteropServices.DllImport("eKasaEFoxComm.dll")>
+    Private Shared Function ConnectUSB(pPort As String) As Integer
+    End Function
+
+    <Runtime.InteropServices.DllImport("eKasaEFoxComm.dll")>
+    Private Shared Function Disconnect(pHandle As Integer) As Integer
+    End Function
+
+    <Runtime.InteropServices.DllImport("eKasaEFoxComm.dll")>
+    Private Shared Function SendCommand(pHandle As Integer, pNazov As String, pParametre As String) As Integer
+    End Function
+
+    <Runtime.InteropServices.DllImport("eKasaEFoxComm.dll")>
+    Private Shared Function GetLastCommandResponse(pHandle As Integer, pOdpoved As Text.StringBuilder, pDlzka As Integer) As Integer
+    End Function
+
+    Protected ReadOnly Cesta As String
+    Protected ReadOnly Fiskal As FM
+    Protected Hlasky As Integer
+    Private ReadOnly HandleTestu As Integer
+
+    Protected Sub New()
+        Cesta = IO.Path.Combine(IO.Path.GetTempPath(), "fmtest-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(Cesta)
+        Environment.SetEnvironmentVariable("EKASA_PAPIER", IO.Path.Combine(Cesta, "papier.txt"))
+        ' Prvé spojenie v procese spustí novú tlačiareň; test ju môže nastaviť ešte pred Start.
+        HandleTestu = ConnectUSB("COM9")
+        Fiskal = New FM(Cesta, 1, 0, Nothing, 0)
+    End Sub
+
+    ''' <summary>Pošle príkaz tlačiarni mimo modulu a vráti jej odpoveď.</summary>
+    Protected Function Prikaz(pNazov As String, pParametre As String) As String
+        Assert.Equal(0, SendCommand(HandleTestu, pNazov, pParametre))
+        Dim odpoved As New Text.StringBuilder(2048)
+        GetLastCommandResponse(HandleTestu, odpoved, odpoved.Capacity)
+        Return odpoved.ToString()
+    End Function
+
+    ''' <summary>Spustí volanie; každé okno správy, ktoré sa počas neho zobrazí, zatvorí a započíta.</summary>
+    Protected Function SOknom(Of T)(pVolanie As Func(Of T)) As T
+        Dim casovac As New Timer With {.Interval = 100}
+        AddHandler casovac.Tick,
+            Sub()
+                For Each okno As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                    If okno.GetType().Name.Contains("MessageBox") Then
+                        Hlasky += 1
+                        okno.Close()
+                    End If
+                Next
+            End Sub
+        casovac.Start()
+        Try
+            Return pVolanie()
+        Finally
+            casovac.Stop()
+            casovac.Dispose()
+        End Try
+    End Function
+
+    Protected Function Start() As Boolean
+        Return SOknom(Function() Fiskal.Inicializacia())
+    End Function
+
+    ''' <summary>Text, ktorý tlačiareň vytlačila.</summary>
+    Protected ReadOnly Property Papier As String
+        Get
+            Dim subor = IO.Path.Combine(Cesta, "papier.txt")
+            Return If(IO.File.Exists(subor), IO.File.ReadAllText(subor), "")
+        End Get
+    End Property
+
+    ''' <summary>Bloček s dvomi položkami (2 x 0,12 A a 1,19 B = 1,43), zaplatený v hotovosti.</summary>
+    Protected Function PredajBlocek(Optional pHotovost As Decimal = 5D) As Boolean
+        Return SOknom(
+            Function()
+                Fiskal.ParagonVytvorit()
+                Fiskal.ParagonPolozkaPridat("1", "Rožok", 2, 0.12, "A", "ks", "")
+                Fiskal.ParagonPolozkaPridat("2", "Mlieko", 1, 1.19, "B", "ks", "")
+                Fiskal.Paragon_PlatidlaInicializacia(CDec(Fiskal.Paragon_SumaCelkom))
+                Fiskal.Paragon_PlatidlaPridatHotovost(pHotovost)
+                Dim vysledok = Fiskal.ParagonUzatvorit("Hlavička", "Päta", "Predavač")
+                Fiskal.ParagonZahodit()
+                Return vysledok
+            End Function)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Fiskal.Destroy()
+        Disconnect(HandleTestu)
+        Try
+            IO.Directory.Delete(Cesta, True)
+        Catch
+        End Try
+    End Sub
+
+End Class
