@@ -1,5 +1,5 @@
 /*
- * STAND-IN for the Elcom EFox eKasa fiscal printer and its communication library
+ * STAND-IN for the eKasa fiscal printer and its communication library
  * eKasaEFoxComm.dll. Neither exists here; this small native library plays one printer in memory
  * so that the library's own code (src/ElcomEKasa) runs unchanged through its DllImports.
  * It exports only the functions that the library calls. Everything the printer would print, and
