@@ -452,7 +452,7 @@ static int command(const char *name, const char *params, char *r) {
             paper(line);
             return 0;
         }
-        snprintf(line, sizeof line, "\nINTERVALOVÝ SÚHRN (%s)\nOd %s do %s\n", n == 2 && atoi(f1) == 1 ? "podrobný" : "súhrnný", s1, s2);
+        snprintf(line, sizeof line, "\nINTERVALOVÝ SÚHRN (%s)\nOd %s do %s\n", atoi(f1) == 1 ? "podrobný" : "súhrnný", s1, s2);
         paper(line);
         int count = 0; long sum = 0;
         for (int i = 0; i < P.nreg; i++) {
