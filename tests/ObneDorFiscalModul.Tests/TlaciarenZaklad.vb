@@ -64,8 +64,28 @@ Public MustInherit Class TlaciarenZaklad
         End Try
     End Function
 
+    ''' <summary>
+    ''' Okno Splash je zdieľané a Mono ho vie ukázať len z vlákna, ktoré ho vytvorilo; xunit však
+    ''' spúšťa testy na rôznych vláknach. Inicializacia preto beží vždy na tomto jednom vlákne.
+    ''' </summary>
+    Private Shared ReadOnly PraceSplash As New Concurrent.BlockingCollection(Of Action)
+    Private Shared ReadOnly VlaknoSplash As Threading.Thread = SpustiVlaknoSplash()
+
+    Private Shared Function SpustiVlaknoSplash() As Threading.Thread
+        Dim vlakno As New Threading.Thread(
+            Sub()
+                For Each praca In PraceSplash.GetConsumingEnumerable()
+                    praca()
+                Next
+            End Sub) With {.IsBackground = True}
+        vlakno.Start()
+        Return vlakno
+    End Function
+
     Protected Function Start() As Boolean
-        Return SOknom(Function() Fiskal.Inicializacia())
+        Dim uloha As New Threading.Tasks.Task(Of Boolean)(Function() SOknom(Function() Fiskal.Inicializacia()))
+        PraceSplash.Add(Sub() uloha.RunSynchronously())
+        Return uloha.Result
     End Function
 
     ''' <summary>Text, ktorý tlačiareň vytlačila.</summary>
