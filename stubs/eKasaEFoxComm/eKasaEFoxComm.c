@@ -11,6 +11,7 @@
 #include <stdlib.h>
 #include <string.h>
 #include <time.h>
+#include <stdarg.h>
 
 #define MAXH 64
 #define MAXDOC 4096
@@ -76,6 +77,15 @@ static long parse_amount(const char *s) {
     while (*s >= '0' && *s <= '9') whole = whole * 10 + (*s++ - '0');
     if (*s == '.' || *s == ',') for (s++; *s >= '0' && *s <= '9'; s++) if (scale > 1) { scale /= 10; frac += (*s - '0') * scale; }
     return (neg ? -1 : 1) * (whole * 1000 + frac);
+}
+
+/* appends formatted text to out, never past size */
+static void append(char *out, size_t size, const char *fmt, ...) {
+    size_t len = strlen(out);
+    va_list args;
+    va_start(args, fmt);
+    if (len < size) vsnprintf(out + len, size - len, fmt, args);
+    va_end(args);
 }
 
 static void paper(const char *text) {
@@ -267,48 +277,44 @@ int EndFiscalReceipt(int h, unsigned char separation) {
         if (labs(total) - labs(paid) > 20) return fail(E_SHORT, "Platby nepokrývajú sumu dokladu");
         if (P.pay_value[1]) due = noncash + round5(total - noncash);
     }
-    char out[BODY + 2048], a[32], b[32], line[LINE], when[32];
+    char out[BODY + 2048] = "", a[32], when[32];
     time_t now = now_printer();
     fmt_date(now, "%d.%m.%Y %H:%M:%S", when, sizeof when);
+    Registered *r = NULL;
     if (P.training) {
-        snprintf(out, sizeof out, "\n*** TRÉNINGOVÝ DOKLAD - NIE JE DAŇOVÝ DOKLAD ***\n%s\n", doc_name(P.doc_type));
+        append(out, sizeof out, "\n*** TRÉNINGOVÝ DOKLAD - NIE JE DAŇOVÝ DOKLAD ***\n%s\n", doc_name(P.doc_type));
     } else {
         register_document();
-        Registered *r = &P.reg[P.nreg - 1];
+        r = &P.reg[P.nreg - 1];
         unsigned long hash = 5381;
         for (const char *s = P.body; *s; s++) hash = hash * 33 + (unsigned char)*s;
         hash ^= (unsigned long)now * 2654435761u ^ (unsigned long)r->number;
         snprintf(r->uid, sizeof r->uid, "O-%08lX%08lX", hash & 0xFFFFFFFFul, (unsigned long)now & 0xFFFFFFFFul);
         snprintf(r->okp, sizeof r->okp, "%08lX-%08lX", (hash >> 7) & 0xFFFFFFFFul, (unsigned long)r->number * 7919ul);
         snprintf(r->pkp, sizeof r->pkp, "PKP%016lX%04X", hash, r->number);
-        snprintf(out, sizeof out, "\n%s\nDKP: %s\nČíslo dokladu: %d\n", doc_name(P.doc_type), P.props[78], r->number);
+        append(out, sizeof out, "\n%s\nDKP: %s\nČíslo dokladu: %d\n", doc_name(P.doc_type), P.props[78], r->number);
     }
-    strncat(out, P.body, sizeof out - strlen(out) - 1);
+    append(out, sizeof out, "%s", P.body);
     if (cash_doc) {
         fmt_amount(P.doc_cash, a);
-        snprintf(line, sizeof line, "Suma: %s\n", a);
-        strncat(out, line, sizeof out - strlen(out) - 1);
+        append(out, sizeof out, "Suma: %s\n", a);
     } else {
         fmt_amount(total, a);
-        snprintf(line, sizeof line, "SPOLU EUR: %s\n", a); strncat(out, line, sizeof out - strlen(out) - 1);
+        append(out, sizeof out, "SPOLU EUR: %s\n", a);
         if (due != total) {
             fmt_amount(due - total, a);
-            snprintf(line, sizeof line, "Zaokrúhlenie: %s\n", a); strncat(out, line, sizeof out - strlen(out) - 1);
+            append(out, sizeof out, "Zaokrúhlenie: %s\n", a);
         }
         for (int i = 1; i <= 5; i++) if (P.pay_value[i]) {
             fmt_amount(P.pay_value[i], a);
-            snprintf(line, sizeof line, "%s: %s\n", *P.pay_name[i] ? P.pay_name[i] : "Platba", a);
-            strncat(out, line, sizeof out - strlen(out) - 1);
+            append(out, sizeof out, "%s: %s\n", *P.pay_name[i] ? P.pay_name[i] : "Platba", a);
         }
-        long change = labs(paid) > labs(due) ? paid - due : 0;
-        fmt_amount(change, b);
-        snprintf(line, sizeof line, "Vydané: %s\n", b); strncat(out, line, sizeof out - strlen(out) - 1);
+        fmt_amount(labs(paid) > labs(due) ? paid - due : 0, a);
+        append(out, sizeof out, "Vydané: %s\n", a);
     }
-    snprintf(line, sizeof line, "%s\n", when); strncat(out, line, sizeof out - strlen(out) - 1);
-    if (!P.training) {
-        Registered *r = &P.reg[P.nreg - 1];
-        snprintf(line, sizeof line, "UID: %s\nOKP: %s\nPKP: %s\n", r->uid, r->okp, r->pkp);
-        strncat(out, line, sizeof out - strlen(out) - 1);
+    append(out, sizeof out, "%s\n", when);
+    if (r) {
+        append(out, sizeof out, "UID: %s\nOKP: %s\nPKP: %s\n", r->uid, r->okp, r->pkp);
         snprintf(P.last_doc, sizeof P.last_doc, "%s", out);
     }
     paper(out);
