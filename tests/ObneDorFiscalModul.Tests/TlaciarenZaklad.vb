@@ -25,11 +25,13 @@ Public MustInherit Class TlaciarenZaklad
     Protected ReadOnly Fiskal As FM
     Protected Hlasky As Integer
     Private ReadOnly HandleTestu As Integer
+    Private ReadOnly SuborPapier As String
 
     Protected Sub New()
         Cesta = IO.Path.Combine(IO.Path.GetTempPath(), "fmtest-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(Cesta)
-        Environment.SetEnvironmentVariable("EKASA_PAPIER", IO.Path.Combine(Cesta, "papier.txt"))
+        SuborPapier = IO.Path.Combine(Cesta, "papier.txt")
+        Environment.SetEnvironmentVariable("EKASA_PAPIER", SuborPapier)
         ' Prvé spojenie v procese spustí novú tlačiareň; test ju môže nastaviť ešte pred Start.
         HandleTestu = ConnectUSB("COM9")
         Fiskal = New FM(Cesta, 1, 0, Nothing, 0)
@@ -69,9 +71,8 @@ Public MustInherit Class TlaciarenZaklad
     ''' spúšťa testy na rôznych vláknach. Inicializacia preto beží vždy na tomto jednom vlákne.
     ''' </summary>
     Private Shared ReadOnly PraceSplash As New Concurrent.BlockingCollection(Of Action)
-    Private Shared ReadOnly VlaknoSplash As Threading.Thread = SpustiVlaknoSplash()
 
-    Private Shared Function SpustiVlaknoSplash() As Threading.Thread
+    Shared Sub New()
         Dim vlakno As New Threading.Thread(
             Sub()
                 For Each praca In PraceSplash.GetConsumingEnumerable()
@@ -79,8 +80,7 @@ Public MustInherit Class TlaciarenZaklad
                 Next
             End Sub) With {.IsBackground = True}
         vlakno.Start()
-        Return vlakno
-    End Function
+    End Sub
 
     Protected Function Start() As Boolean
         Dim uloha As New Threading.Tasks.Task(Of Boolean)(Function() SOknom(Function() Fiskal.Inicializacia()))
@@ -91,20 +91,19 @@ Public MustInherit Class TlaciarenZaklad
     ''' <summary>Text, ktorý tlačiareň vytlačila.</summary>
     Protected ReadOnly Property Papier As String
         Get
-            Dim subor = IO.Path.Combine(Cesta, "papier.txt")
-            Return If(IO.File.Exists(subor), IO.File.ReadAllText(subor), "")
+            Return If(IO.File.Exists(SuborPapier), IO.File.ReadAllText(SuborPapier), "")
         End Get
     End Property
 
     ''' <summary>Bloček s dvomi položkami (2 x 0,12 A a 1,19 B = 1,43), zaplatený v hotovosti.</summary>
-    Protected Function PredajBlocek(Optional pHotovost As Decimal = 5D) As Boolean
+    Protected Function PredajBlocek() As Boolean
         Return SOknom(
             Function()
                 Fiskal.ParagonVytvorit()
                 Fiskal.ParagonPolozkaPridat("1", "Rožok", 2, 0.12, "A", "ks", "")
                 Fiskal.ParagonPolozkaPridat("2", "Mlieko", 1, 1.19, "B", "ks", "")
                 Fiskal.Paragon_PlatidlaInicializacia(CDec(Fiskal.Paragon_SumaCelkom))
-                Fiskal.Paragon_PlatidlaPridatHotovost(pHotovost)
+                Fiskal.Paragon_PlatidlaPridatHotovost(5D)
                 Dim vysledok = Fiskal.ParagonUzatvorit("Hlavička", "Päta", "Predavač")
                 Fiskal.ParagonZahodit()
                 Return vysledok
