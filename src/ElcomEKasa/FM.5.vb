@@ -644,6 +644,8 @@ Partial Public Class FM
 
         If OK = False Then Return False
 
+        ' Ak tlačiareň príkaz odmietne, režim ostáva, ako bol.
+        Dim bolZapnuty As Boolean = TreningovyRezimZapnuty
         TreningovyRezimZapnuty = p_Zapnut
 
         If p_Zapnut Then
@@ -651,7 +653,8 @@ Partial Public Class FM
             If BeginTraining() = 0 Then
                 tmpData = True
             Else
-                tmpData = True
+                tmpData = False
+                TreningovyRezimZapnuty = bolZapnuty
             End If
 
         Else
@@ -660,6 +663,7 @@ Partial Public Class FM
                 tmpData = True
             Else
                 tmpData = False
+                TreningovyRezimZapnuty = bolZapnuty
             End If
 
         End If

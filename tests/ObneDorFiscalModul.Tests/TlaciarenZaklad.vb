@@ -18,6 +18,10 @@ Public MustInherit Class TlaciarenZaklad
     End Function
 
     <Runtime.InteropServices.DllImport("eKasaEFoxComm.dll")>
+    Private Shared Function BeginNonFiscal(pHandle As Integer) As Integer
+    End Function
+
+    <Runtime.InteropServices.DllImport("eKasaEFoxComm.dll")>
     Private Shared Function GetLastCommandResponse(pHandle As Integer, pOdpoved As Text.StringBuilder, pDlzka As Integer) As Integer
     End Function
 
@@ -44,6 +48,11 @@ Public MustInherit Class TlaciarenZaklad
         GetLastCommandResponse(HandleTestu, odpoved, odpoved.Capacity)
         Return odpoved.ToString()
     End Function
+
+    ''' <summary>Otvorí na tlačiarni nefiškálny doklad mimo modulu, takže tlačiareň odmieta ďalšie príkazy.</summary>
+    Protected Sub OtvorNefiskalnyDoklad()
+        Assert.Equal(0, BeginNonFiscal(HandleTestu))
+    End Sub
 
     ''' <summary>Spustí volanie; každé okno správy, ktoré sa počas neho zobrazí, zatvorí a započíta.</summary>
     Protected Function SOknom(Of T)(pVolanie As Func(Of T)) As T

@@ -202,6 +202,11 @@ Public Class UlohyTest
         Assert.False(Fiskal.ParagonUlozitTextovuKopiu)
         Assert.True(Fiskal.TreningovyRezim(False))
         Assert.True(Fiskal.ParagonUlozitTextovuKopiu)
+
+        ' Tlačiareň s otvoreným dokladom zmenu režimu odmietne a režim ostane, ako bol.
+        OtvorNefiskalnyDoklad()
+        Assert.False(Fiskal.TreningovyRezim(True))
+        Assert.True(Fiskal.ParagonUlozitTextovuKopiu)
     End Sub
 
     <Fact>
