@@ -346,10 +346,15 @@ Namespace ElcomEKasa
                                 Me._SumaCelkom_0 -= Polozka.Cena
                         End Select
 
-                    ' Rate code "4" is always subtracted from the zero-rate total, whatever the
-                    ' item type. Codes other than A, B, C, 0 and 4 contribute to no total.
+                    ' Rate code "4" (returnable packaging) counts in the zero-rate total by the
+                    ' same rule as "0". Codes other than A, B, C, 0 and 4 contribute to no total.
                     Case "4"
-                        Me._SumaCelkom_0 -= Polozka.Cena
+                        Select Case Polozka.Typ
+                            Case ePolozkaTyp.Normalna, ePolozkaTyp.Prirazka
+                                Me._SumaCelkom_0 += Polozka.Cena
+                            Case Else
+                                Me._SumaCelkom_0 -= Polozka.Cena
+                        End Select
                 End Select
             Next
 

@@ -39,6 +39,10 @@ Public Class PravidlaTest
         Assert.Equal(2.53, Fiskal.Paragon_SumaDPH_A)
         Assert.Equal(2.28, Fiskal.Paragon_SumaDPH_B)
         Assert.Equal(8.47, Fiskal.Paragon_SumaBez_A)
+
+        ' Bežná položka v skupine 4 sa pripočíta ako v skupine 0.
+        Fiskal.ParagonPolozkaPridat("9", "Obal", 1, 0.2, "4", "ks", "")
+        Assert.Equal(2.05, Fiskal.Paragon_SumaCelkom_0)
     End Sub
 
     <Fact>
