@@ -552,13 +552,14 @@ Namespace ElcomEKasa
 
             ' Vyskúšam či existuje adresár pre uloženie JOURNAL dát
             Dim ErrAdr As Boolean = False
-            ' If the directory cannot be created, nothing is written and the method returns
-            ' without an error.
+            ' If the directory cannot be created, a message says so and nothing is written.
             If My.Computer.FileSystem.DirectoryExists(FileInfo.DirectoryName) = False Then
                 Try
                     My.Computer.FileSystem.CreateDirectory(FileInfo.DirectoryName)
                 Catch exx As Exception
                     ErrAdr = True
+                    MessageBox.Show("Nie je možné vytvoriť adresár: """ & FileInfo.DirectoryName & """!" &
+                                    vbNewLine & vbNewLine & exx.Message, "Pozor", MessageBoxButtons.OK, MessageBoxIcon.Stop)
                 End Try
             End If
             If ErrAdr = False Then Ostatne.StrToFile(Vysledok, FileInfo.FullName, False)

@@ -271,7 +271,7 @@ Public Class UlohyTest
     Public Sub Journal_ObnovZDiskuSDiakritikouAParagonUzatvorit()
         Start()
         SOknom(Function() Fiskal.ParagonVytvorit())
-        Fiskal.ParagonPolozkaPridat("1|2", "Rožok ťahaný", 3, 0.15, "A", "ks", "čerstvý")
+        Fiskal.ParagonPolozkaPridat("1|2", "Rožok; ťahaný", 3, 0.15, "A", "ks", "čerstvý")
         Fiskal.ParagonPolozkaPridatZlava("2", "Zľava", 1, 0.05, "A", "", "")
         Dim id = Fiskal.Paragon_ID
         Dim suma = Fiskal.Paragon_SumaCelkom
@@ -282,7 +282,7 @@ Public Class UlohyTest
 
         Assert.Equal(id, kopia.ID)
         Assert.Equal(CDec(suma), kopia.SumaCelkom)
-        Assert.Equal("Rožok ťahaný", kopia.Obsah(0).Nazov)
+        Assert.Equal("Rožok; ťahaný", kopia.Obsah(0).Nazov)
         Assert.Equal("1|2", kopia.Obsah(0).IDPolozky)
         Assert.Equal("čerstvý", kopia.Obsah(0).Poznamka)
         Assert.Equal(ePolozkaTyp.Zlava, kopia.Obsah(1).Typ)
