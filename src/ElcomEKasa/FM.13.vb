@@ -6,7 +6,7 @@ Partial Public Class FM
     ''' The response has eight tab fields: date as ddMMyyyyHHmmss, number, registration state, UID,
     ''' OKP, PKP, eKasa error code and text. An empty date field means no document exists yet and
     ''' leaves the date as Nothing. All outputs are reset first, so a failed command yields number
-    ''' 0.
+    ''' 0. A response that cannot be parsed returns _ERROR.
     ''' </summary>
     Private Function GetLastRegisteredReceiptInfo(ByRef p_Datum As Date, ByRef p_Cislo As Integer, ByRef p_Stav As eStavRegistracie, ByRef p_UID As String, ByRef p_OKP As String, ByRef p_PKP As String, ByRef p_eKasaChybaKod As Integer, ByRef p_eKasaChybaPopis As String) As Integer
         Dim ReturnStr As String = String.Empty
@@ -48,7 +48,7 @@ Partial Public Class FM
         End Try
 
         If parseError Then
-            Return CommandNum
+            Return _ERROR
         Else
             Return _NO_ERROR
         End If
