@@ -22,13 +22,13 @@ Partial Public Class FM
     End Property
 
     ''' <summary>
-    ''' Replaces the dot with a comma before converting with the current culture. Any conversion
-    ''' failure gives 999.
+    ''' Replaces a comma with a dot before converting with the invariant culture, so the result
+    ''' does not depend on the current culture. Any conversion failure gives 999.
     ''' </summary>
     Public ReadOnly Property ProtokolNum As Double
         Get
             Try
-                Return Convert.ToDouble(Protokol.Replace(".", ","))
+                Return Convert.ToDouble(Protokol.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture)
             Catch ex As Exception
                 Return 999
             End Try
