@@ -369,6 +369,8 @@ Partial Public Class FM
         End If
 
         _Paragon_VytlacenyOK = PrintFiscalReceipt(Paragon_ID, p_Hlavicka, p_Pata, p_Predavac, hodnotaCislaVlastnehoBlocku)
+        ' A receipt that failed part way left the logo switched on.
+        If Not _Paragon_VytlacenyOK Then TlaceneLogoVypnut()
 
         ' prepíše sa len vtedy ak prišla aspoň nejaká hodnota
 
@@ -1129,6 +1131,7 @@ Partial Public Class FM
         CashDraverOpen(1)
 
         tmpData = PrintInvoice(False, ParagonUhradaFa_ID, pTextUhrady, pSuma, pPoznamka)
+        If Not tmpData Then TlaceneLogoVypnut()
         If TestPapierSkoroChyba() Then MBv(ChybaSkoroPapier)
 
         Return tmpData
@@ -1279,6 +1282,7 @@ Partial Public Class FM
         NacitajBuduce_ParagonCislo_CisloDU()
         CashDraverOpen(1)
         Dim Result = PrintInvoice(True, UhradaFaMulti.ID, UhradaFaMulti.Obsah(0).Text, UhradaFaMulti.SumaCelkom, p_Pata)
+        If Not Result Then TlaceneLogoVypnut()
         If TestPapierSkoroChyba() Then MBv(ChybaSkoroPapier)
 
         Return Result

@@ -2021,7 +2021,8 @@ Partial Public Class FM
     End Function
 
     ''' <summary>
-    ''' Paired with TlaceneLogoVypnut after the document. Does nothing when no logo is stored.
+    ''' Paired with TlaceneLogoVypnut after the document; when a receipt or an invoice payment
+    ''' fails part way, its caller switches the logo off. Does nothing when no logo is stored.
     ''' </summary>
     Private Sub TlaceneLogoZapnut()
         If GrafickeLogo Then SetProperty("HeaderBitmap", "1")
