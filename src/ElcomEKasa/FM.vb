@@ -2250,6 +2250,7 @@ Partial Public Class FM
             If String.IsNullOrEmpty(tmpRiadok.Trim) Then Continue For
             PrintRetNumber = PrintNormal(tmpRiadok)
             If PrintRetNumber <> 0 Then
+                EndNonFiscal(p_OdstrihnutPapier)
                 Return False
             End If
         Next
