@@ -89,7 +89,7 @@ Partial Public Class FM
     ''' <summary>
     ''' Prints a cash movement document. printRecCash sends the amount with four decimals and
     ''' payment entry 1, followed by the description lines. Errors are shown and their codes
-    ''' returned unchanged.
+    ''' returned unchanged; a description line that fails to print returns _ERROR.
     ''' </summary>
     Private Function Cash(ByVal pTransactionId As String, ByVal pSuma As Decimal, ByVal pPopis As String, ByVal pVyber As Boolean) As Integer
         Dim POS As Integer
@@ -116,7 +116,7 @@ Partial Public Class FM
             Return CommandNum
         End If
 
-        PridajTextoveRiadky(pPopis)
+        If PridajTextoveRiadky(pPopis) = False Then Return _ERROR
 
         POS = EndFiscalReceipt()
         If POS <> _NO_ERROR Then
