@@ -442,7 +442,9 @@ Namespace ElcomEKasa
         Private Function VratPole(ByVal Riadok As String, ByVal Poradie As Integer) As String
             Dim Vysledok As String = ""
             ' ošetrenie na rušenie úvodzoviek okolo poľa.
-            Vysledok = Riadok.Split(";")(Poradie)
+            ' Fields are split only at a semicolon between two quotes, so a semicolon inside a
+            ' name or note stays in its field.
+            Vysledok = RegularExpressions.Regex.Split(Riadok, "(?<="");(?="")")(Poradie)
             ' Drops the first and last character, which are the quotes written by UlozNaDisk. For
             ' example, "5" (three characters) gives 5. A field of two characters or fewer, such as
             ' the empty "", gives an empty string.
