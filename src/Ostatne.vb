@@ -35,10 +35,10 @@ Module Ostatne
         Try
             ' Code page 1250 is the Windows Central European encoding, so the file is read as that
             ' code page and not as UTF-8.
-            With New IO.StreamReader(Subor, System.Text.Encoding.GetEncoding(1250))
-                FileToStr = .ReadToEnd
-                .Close()
-            End With
+            Using r As New IO.StreamReader(Subor, System.Text.Encoding.GetEncoding(1250))
+                FileToStr = r.ReadToEnd
+                r.Close()
+            End Using
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("Nie je možné načítať súbor: """ & fi.FullName &
                                                  """!" & vbNewLine & vbNewLine & ex.Message,
@@ -54,10 +54,10 @@ Module Ostatne
                 My.Computer.FileSystem.CreateDirectory(fi.DirectoryName)
             End If
             ' PridavatNaKoniecSuboru = True appends; False overwrites the whole file.
-            With New IO.StreamWriter(Subor, PridavatNaKoniecSuboru, System.Text.Encoding.GetEncoding(1250))
-                .Write(Text)
-                .Close()
-            End With
+            Using w As New IO.StreamWriter(Subor, PridavatNaKoniecSuboru, System.Text.Encoding.GetEncoding(1250))
+                w.Write(Text)
+                w.Close()
+            End Using
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("Nie je možné zapísať súbor: """ & fi.FullName & """!" &
                                           vbNewLine & vbNewLine & ex.Message, "Pozor", Windows.Forms.MessageBoxButtons.OK,
@@ -73,10 +73,10 @@ Module Ostatne
                 My.Computer.FileSystem.CreateDirectory(fi.DirectoryName)
             End If
             ' Encoding.UTF8 writes a byte order mark at the start of a new file.
-            With New IO.StreamWriter(Subor, PridavatNaKoniecSuboru, System.Text.Encoding.UTF8)
-                .Write(Text)
-                .Close()
-            End With
+            Using w As New IO.StreamWriter(Subor, PridavatNaKoniecSuboru, System.Text.Encoding.UTF8)
+                w.Write(Text)
+                w.Close()
+            End Using
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("Nie je možné zapísať súbor: """ & fi.FullName & """!" &
                                           vbNewLine & vbNewLine & ex.Message, "Pozor", Windows.Forms.MessageBoxButtons.OK,
