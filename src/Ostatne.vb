@@ -160,11 +160,12 @@ Module Ostatne
     ''' <param name="Text">text na analýzu</param>
     ''' <returns>text obsahujúce iba povolené znaky</returns>
     Friend Function IbaPovoleneZnaky(Text As String) As String
-        ' Unlike the two functions above, the result is not trimmed.
+        ' Every character outside the allowed set becomes a space. Unlike the two functions
+        ' above, the result is not trimmed.
         Return ChrTran(Text, ChrTran(Text,
                                      "abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZáäćčďéěíĺľńňóôŕřśšťúůýźžÁÄĆČĎÉĚÍĹĽŃŇÓÔŔŘŚŠŤÚŮÝŹŽ" &
                                      "0123456789~!?@#$%^*()_+|/\-=[]{};:,. ",
-                                     " "), " ")
+                                     " "), Space(Text.Length))
     End Function
 
 
