@@ -206,7 +206,7 @@ Module Ostatne
         s &= String.Format(" Dátum EXE: {0}{1}", FM.VerziaDatum, vbNewLine)
 
         s &= String.Format(" Pamäť: {0}{1}",
-             VelkostBajty(Convert.ToUInt32(System.Diagnostics.Process.GetCurrentProcess.PrivateMemorySize64)),
+             VelkostBajty(Convert.ToUInt64(System.Diagnostics.Process.GetCurrentProcess.PrivateMemorySize64)),
              vbNewLine)
 
         s &= String.Format("{0}{1}", "", vbNewLine)
