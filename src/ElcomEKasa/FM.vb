@@ -1627,7 +1627,7 @@ Partial Public Class FM
         If p_vatId = 3 Then p_flagSpecialRegulation = 0
 
         paragraphNumber = _EFox_SaleItemNum(Handle, p_type, p_itemName, FormatDecimalToInt(p_price, 3), FormatDecimalToInt(p_quantity, 3), p_vatId, p_flagSpecialRegulation, FormatDecimalToInt(p_unitPrice, 3), p_unitName, p_Referencia, String.Empty, String.Empty)
-        If paragraphNumber <> 0 Then
+        If paragraphNumber <> _NO_ERROR Then
             returnErrorNumber = paragraphNumber
             Return returnErrorNumber
         End If
@@ -1649,7 +1649,7 @@ Partial Public Class FM
 
         paragraphNumber = _EFox_ItemAdjustNum(Handle, p_type, p_description, FormatDecimalToInt(p_value, 3), p_vatId, p_flagSpecialRegulation, String.Empty, String.Empty)
 
-        If paragraphNumber <> 0 Then
+        If paragraphNumber <> _NO_ERROR Then
             returnErrorNumber = paragraphNumber
             Return returnErrorNumber
         End If
@@ -1679,7 +1679,7 @@ Partial Public Class FM
         Dim paragraphNumber As Integer
 
         paragraphNumber = _EFox_PaymentIdNum(Handle, FormatDecimalToInt(p_totalValue, 3), FormatDecimalToInt(p_paymentValue, 3), p_paymentTyp, p_preLine, p_posLine)
-        If paragraphNumber <> 0 Then
+        If paragraphNumber <> _NO_ERROR Then
             returnErrorNumber = paragraphNumber
             Return returnErrorNumber
         End If
@@ -1702,7 +1702,7 @@ Partial Public Class FM
             tmpRiadok = IbaPovoleneZnaky(tmpRiadok)
             If tmpRiadok.Length > SirkaTlace Then tmpRiadok = Left(tmpRiadok, SirkaTlace)
             If String.IsNullOrEmpty(tmpRiadok.Trim()) Then Continue For
-            If PrintRecMessage(2, tmpRiadok) <> 0 Then
+            If PrintRecMessage(2, tmpRiadok) <> _NO_ERROR Then
                 Return False
             End If
         Next
@@ -1981,7 +1981,7 @@ Partial Public Class FM
 
         End While
 
-        If iRetBF <> 0 Then Return iRetBF
+        If iRetBF <> _NO_ERROR Then Return iRetBF
 
         Return _NO_ERROR
     End Function
@@ -2031,7 +2031,7 @@ Partial Public Class FM
             End If
         Loop Until iRetEF = _NO_ERROR Or pokusy >= 10
 
-        If iRetEF <> 0 Then Return iRetEF
+        If iRetEF <> _NO_ERROR Then Return iRetEF
         Return _NO_ERROR
     End Function
 
@@ -2044,7 +2044,7 @@ Partial Public Class FM
             iRetEF = _EFox_EndFiscalReceipt(Handle, pSeparation)
         Loop Until iRetEF = _NO_ERROR Or pokusy >= 3
 
-        If iRetEF <> 0 Then
+        If iRetEF <> _NO_ERROR Then
             If iRetEF = 111 Then
                 ResetFiscalPrinter()
             End If
@@ -2172,7 +2172,7 @@ Partial Public Class FM
         '      FP_TS_FAILED = 5                                ///< Transaction failed
         '      FP_TS_STARTED = 6                               ///< Transaction is still/already started
 
-        If GetTransactionStatus(p_Id, StatusInt) <> 0 Then
+        If GetTransactionStatus(p_Id, StatusInt) <> _NO_ERROR Then
             returnOK = False
         Else
             Select Case StatusInt
@@ -2269,7 +2269,7 @@ Partial Public Class FM
         Dim PrintRetNumber As Integer
 
         PrintRetNumber = BeginNonFiscal()
-        If PrintRetNumber <> 0 Then
+        If PrintRetNumber <> _NO_ERROR Then
             Return False
         End If
 
@@ -2282,14 +2282,14 @@ Partial Public Class FM
             If tmpRiadok.Length > SirkaTlace Then tmpRiadok = Left(tmpRiadok, SirkaTlace)
             If String.IsNullOrEmpty(tmpRiadok.Trim) Then Continue For
             PrintRetNumber = PrintNormal(tmpRiadok)
-            If PrintRetNumber <> 0 Then
+            If PrintRetNumber <> _NO_ERROR Then
                 EndNonFiscal(p_OdstrihnutPapier)
                 Return False
             End If
         Next
 
         PrintRetNumber = EndNonFiscal(p_OdstrihnutPapier)
-        If PrintRetNumber <> 0 Then
+        If PrintRetNumber <> _NO_ERROR Then
             Return False
         End If
 
@@ -2302,7 +2302,7 @@ Partial Public Class FM
     Private Function BeginNonFiscal() As Integer
         Dim iResult As Integer
         iResult = _EFox_BeginNonFiscal(Handle)
-        If iResult <> 0 Then
+        If iResult <> _NO_ERROR Then
             If iResult = 231 Then
                 MBx("Bola aktivovaná požiadavka na aktualizáciu firmware!", "Je potrebný reštart aplikácie.")
             End If
@@ -2314,7 +2314,7 @@ Partial Public Class FM
     Private Function PrintNormal(ByVal p_text As String) As Integer
         Dim iResult As Integer
         iResult = _EFox_PrintNormal(Handle, p_text)
-        If iResult <> 0 Then
+        If iResult <> _NO_ERROR Then
             Return iResult
         End If
         Return _NO_ERROR
@@ -2324,7 +2324,7 @@ Partial Public Class FM
         Dim iResult As Integer
 
         iResult = _EFox_EndNonFiscal(Handle, p_separation)
-        If iResult <> 0 Then
+        If iResult <> _NO_ERROR Then
             Return iResult
         End If
 
@@ -2476,10 +2476,10 @@ Partial Public Class FM
         Dim tmpData As String = ""
 
         Dim tmpBitmapMemorySize As Integer
-        If GetProperty("BitmapMemorySize", tmpData) = 0 Then tmpBitmapMemorySize = Convert.ToInt32(tmpData)
+        If GetProperty("BitmapMemorySize", tmpData) = _NO_ERROR Then tmpBitmapMemorySize = Convert.ToInt32(tmpData)
 
         Dim tmpBitmapMemoryFreeSpace As Integer
-        If GetProperty("BitmapMemoryFreeSpace", tmpData) = 0 Then tmpBitmapMemoryFreeSpace = Convert.ToInt32(tmpData)
+        If GetProperty("BitmapMemoryFreeSpace", tmpData) = _NO_ERROR Then tmpBitmapMemoryFreeSpace = Convert.ToInt32(tmpData)
 
         Dim tmpBlnPouzitie As Boolean
 
@@ -3425,7 +3425,7 @@ Partial Public Class FM
         Catch ex As Exception
         End Try
 
-        If Handle <> 0 AndAlso _EFox_Disconnect(Handle) <> 0 Then Return False
+        If Handle <> 0 AndAlso _EFox_Disconnect(Handle) <> _NO_ERROR Then Return False
         _Handle = 0
 
         Return True
@@ -3509,11 +3509,11 @@ Partial Public Class FM
         pRiadok1 = Left(pRiadok1.PadRight(LCDPocetZnakov), LCDPocetZnakov)
         pRiadok2 = Left(pRiadok2.PadRight(LCDPocetZnakov), LCDPocetZnakov)
 
-        If DisplayTextAt(1, 1, pRiadok1) <> 0 Then Return False
+        If DisplayTextAt(1, 1, pRiadok1) <> _NO_ERROR Then Return False
 
         tmpData = True
 
-        If DisplayTextAt(2, 1, pRiadok2) <> 0 Then Return False
+        If DisplayTextAt(2, 1, pRiadok2) <> _NO_ERROR Then Return False
 
         tmpData = True
 
@@ -3527,7 +3527,7 @@ Partial Public Class FM
 
         If OK = False Then Return False
 
-        If ClearDisplay(0) = 0 Then
+        If ClearDisplay(0) = _NO_ERROR Then
 
             tmpData = True
 
@@ -3551,7 +3551,7 @@ Partial Public Class FM
 
         End If
 
-        If CashDraverOpen(pCisloZasuvky) = 0 Then
+        If CashDraverOpen(pCisloZasuvky) = _NO_ERROR Then
 
             tmpData = True
 
@@ -3574,7 +3574,7 @@ Partial Public Class FM
 
         If TestTlaciarnePredTlacou() = False Then Return False
 
-        If ResetFiscalPrinter() = 0 Then
+        If ResetFiscalPrinter() = _NO_ERROR Then
 
             tmpData = True
 
@@ -3905,7 +3905,7 @@ Partial Public Class FM
 
         End If
 
-        If ImmediatelySound() = 0 Then
+        If ImmediatelySound() = _NO_ERROR Then
 
             tmpData = True
 
@@ -4084,7 +4084,7 @@ Partial Public Class FM
 
         If p_Zapnut Then
 
-            If BeginTraining() = 0 Then
+            If BeginTraining() = _NO_ERROR Then
                 tmpData = True
             Else
                 tmpData = False
@@ -4093,7 +4093,7 @@ Partial Public Class FM
 
         Else
 
-            If EndTraining() = 0 Then
+            If EndTraining() = _NO_ERROR Then
                 tmpData = True
             Else
                 tmpData = False
@@ -4122,7 +4122,7 @@ Partial Public Class FM
 
         If TestTlaciarnePredTlacou() = False Then Return False
 
-        If GetProperty("PrinterState", resultasString) = 0 Then
+        If GetProperty("PrinterState", resultasString) = _NO_ERROR Then
             If resultasString = "1" Then
                 ' OK
             Else
@@ -4133,7 +4133,7 @@ Partial Public Class FM
         NacitajBuduce_ParagonCislo_CisloDU()
 
         CashDraverOpen(1)
-        Return (Cash(VratUnikatneID16(), Convert.ToDecimal(pSuma), pPoznamka, False) = 0)
+        Return (Cash(VratUnikatneID16(), Convert.ToDecimal(pSuma), pPoznamka, False) = _NO_ERROR)
 
     End Function
 
@@ -4152,7 +4152,7 @@ Partial Public Class FM
 
         If TestTlaciarnePredTlacou() = False Then Return False
 
-        If GetProperty("PrinterState", resultasString) = 0 Then
+        If GetProperty("PrinterState", resultasString) = _NO_ERROR Then
             If resultasString = "1" Then
                 ' OK
             Else
@@ -4165,7 +4165,7 @@ Partial Public Class FM
 
         CashDraverOpen(1)
 
-        Return (Cash(VratUnikatneID16(), Convert.ToDecimal(pSuma), pPoznamka, True) = 0)
+        Return (Cash(VratUnikatneID16(), Convert.ToDecimal(pSuma), pPoznamka, True) = _NO_ERROR)
 
     End Function
 
@@ -4224,7 +4224,7 @@ Partial Public Class FM
 
         tmpData = True
 
-        If GetProperty("VatSummaryPrinting", resultasString) = 0 Then
+        If GetProperty("VatSummaryPrinting", resultasString) = _NO_ERROR Then
 
             If resultasString = "0" Then
 
@@ -4250,7 +4250,7 @@ Partial Public Class FM
 
         If OK = False Then Return 0
 
-        If GetData(FP_GD_GRAND_TOTAL, tmpReturn) = 0 Then
+        If GetData(FP_GD_GRAND_TOTAL, tmpReturn) = _NO_ERROR Then
 
             Try
 
@@ -4279,7 +4279,7 @@ Partial Public Class FM
 
         If OK = False Then Return Nothing
 
-        If GetData(FP_GD_DAILY_TOTAL, tmpReturn) = 0 Then
+        If GetData(FP_GD_DAILY_TOTAL, tmpReturn) = _NO_ERROR Then
 
             Try
 
@@ -4304,7 +4304,7 @@ Partial Public Class FM
 
         If OK = False Then Return 0
 
-        If GetData(FP_GD_CASH_IN_TOTAL, tmpReturn) = 0 Then
+        If GetData(FP_GD_CASH_IN_TOTAL, tmpReturn) = _NO_ERROR Then
             Try
                 tmpData = Convert.ToDouble(tmpReturn, System.Globalization.CultureInfo.InvariantCulture)
             Catch ex As Exception
@@ -4323,7 +4323,7 @@ Partial Public Class FM
 
         If OK = False Then Return 0
 
-        If GetData(FP_GD_CASH_OUT_TOTAL, tmpReturn) = 0 Then
+        If GetData(FP_GD_CASH_OUT_TOTAL, tmpReturn) = _NO_ERROR Then
             Try
                 tmpData = Val(tmpReturn)
             Catch ex As Exception
@@ -4350,7 +4350,7 @@ Partial Public Class FM
             Return 0
         End If
 
-        If GetTotalizer(FP_GT_INVOICE, tmpReturn) = 0 Then
+        If GetTotalizer(FP_GT_INVOICE, tmpReturn) = _NO_ERROR Then
 
             Try
                 invoiceTotalizer = Convert.ToDouble(tmpReturn, System.Globalization.CultureInfo.InvariantCulture)
@@ -4360,7 +4360,7 @@ Partial Public Class FM
 
         End If
 
-        If GetTotalizer(FP_GT_INVOICE_REFUND, tmpReturn) = 0 Then
+        If GetTotalizer(FP_GT_INVOICE_REFUND, tmpReturn) = _NO_ERROR Then
 
             Try
                 invoiceRefundTotalizer = Convert.ToDouble(tmpReturn, System.Globalization.CultureInfo.InvariantCulture)
@@ -4551,7 +4551,7 @@ Partial Public Class FM
 
         If TestTlaciarnePredTlacou() = False Then Return False
 
-        If GetProperty("PrinterState", returnStr) = 0 Then
+        If GetProperty("PrinterState", returnStr) = _NO_ERROR Then
             If returnStr = "1" Then
                 ' OK
             Else
@@ -4612,7 +4612,7 @@ Partial Public Class FM
 
         If OK = False Then Return False
 
-        If DisplayTextAt(0, 0, "") <> 0 Then Return False
+        If DisplayTextAt(0, 0, "") <> _NO_ERROR Then Return False
 
         tmpData = True
 
@@ -4640,7 +4640,7 @@ Partial Public Class FM
 
         If TestDatumJeRozdiel() = False Then Return False
 
-        If GetProperty("PrinterState", returnStr) = 0 Then
+        If GetProperty("PrinterState", returnStr) = _NO_ERROR Then
 
             If returnStr = "1" Then
                 ' OK
@@ -4813,7 +4813,7 @@ Partial Public Class FM
 
         If OK = False Then Return False
 
-        Return PrintUnsentDataMsgReport() = 0
+        Return PrintUnsentDataMsgReport() = _NO_ERROR
 
     End Function
 
