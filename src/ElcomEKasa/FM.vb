@@ -1108,7 +1108,7 @@ Partial Public Class FM
     ''' <param name="pDateType">Typ dátumu.</param>
     ''' <param name="pNavrat">Navrátená hodnota.</param>
     Private Function GetDateTime(ByVal pDateType As Byte, ByRef pNavrat As Date) As Integer
-        Dim NewGetDateTime As Date
+        Dim ReturnDateTime As Date
         Dim P_Date As String = String.Empty
         Dim CommandNum As Integer
 
@@ -1127,8 +1127,8 @@ Partial Public Class FM
             "ddMMyyyyHHmm",
             System.Globalization.CultureInfo.InvariantCulture,
             Globalization.DateTimeStyles.None,
-            NewGetDateTime)
-        pNavrat = NewGetDateTime
+            ReturnDateTime)
+        pNavrat = ReturnDateTime
 
         Return _NO_ERROR
     End Function
@@ -1164,7 +1164,7 @@ Partial Public Class FM
     ''' Drawer 1 is opened before every receipt, cash movement and invoice payment printed by this
     ''' class.
     ''' </summary>
-    Private Function CashDraverOpen(ByVal pZasuvkaCislo As Integer) As Integer
+    Private Function CashDrawerOpen(ByVal pZasuvkaCislo As Integer) As Integer
         Dim ReturnStr As String = String.Empty
         Dim CommandNum As Integer
 
@@ -1621,14 +1621,14 @@ Partial Public Class FM
     ''' </summary>
     Private Function SaleItem(ByVal p_type As Integer, ByVal p_itemName As String, ByVal p_price As Decimal, ByVal p_quantity As Decimal, ByVal p_vatId As Integer, ByVal p_unitPrice As Decimal, ByVal p_unitName As String, ByVal p_Referencia As String) As Integer
         Dim returnErrorNumber As Integer
-        Dim paragraphNumber As Integer
+        Dim CommandNum As Integer
         Dim p_flagSpecialRegulation As Integer = -1
 
         If p_vatId = 3 Then p_flagSpecialRegulation = 0
 
-        paragraphNumber = _EFox_SaleItemNum(Handle, p_type, p_itemName, FormatDecimalToInt(p_price, 3), FormatDecimalToInt(p_quantity, 3), p_vatId, p_flagSpecialRegulation, FormatDecimalToInt(p_unitPrice, 3), p_unitName, p_Referencia, String.Empty, String.Empty)
-        If paragraphNumber <> _NO_ERROR Then
-            returnErrorNumber = paragraphNumber
+        CommandNum = _EFox_SaleItemNum(Handle, p_type, p_itemName, FormatDecimalToInt(p_price, 3), FormatDecimalToInt(p_quantity, 3), p_vatId, p_flagSpecialRegulation, FormatDecimalToInt(p_unitPrice, 3), p_unitName, p_Referencia, String.Empty, String.Empty)
+        If CommandNum <> _NO_ERROR Then
+            returnErrorNumber = CommandNum
             Return returnErrorNumber
         End If
 
@@ -1642,15 +1642,15 @@ Partial Public Class FM
     ''' </summary>
     Private Function ItemAdjust(ByVal p_type As Integer, ByVal p_description As String, ByVal p_value As Decimal, ByVal p_vatId As Integer) As Integer
         Dim returnErrorNumber As Integer
-        Dim paragraphNumber As Integer
+        Dim CommandNum As Integer
         Dim p_flagSpecialRegulation As Integer = -1
 
         If p_vatId = 3 Then p_flagSpecialRegulation = 0
 
-        paragraphNumber = _EFox_ItemAdjustNum(Handle, p_type, p_description, FormatDecimalToInt(p_value, 3), p_vatId, p_flagSpecialRegulation, String.Empty, String.Empty)
+        CommandNum = _EFox_ItemAdjustNum(Handle, p_type, p_description, FormatDecimalToInt(p_value, 3), p_vatId, p_flagSpecialRegulation, String.Empty, String.Empty)
 
-        If paragraphNumber <> _NO_ERROR Then
-            returnErrorNumber = paragraphNumber
+        If CommandNum <> _NO_ERROR Then
+            returnErrorNumber = CommandNum
             Return returnErrorNumber
         End If
 
@@ -1676,11 +1676,11 @@ Partial Public Class FM
     ''' </summary>
     Private Function Payment(ByVal p_totalValue As Decimal, ByVal p_paymentValue As Decimal, ByVal p_paymentTyp As Integer, ByVal p_preLine As String, ByVal p_posLine As String) As Integer
         Dim returnErrorNumber As Integer
-        Dim paragraphNumber As Integer
+        Dim CommandNum As Integer
 
-        paragraphNumber = _EFox_PaymentIdNum(Handle, FormatDecimalToInt(p_totalValue, 3), FormatDecimalToInt(p_paymentValue, 3), p_paymentTyp, p_preLine, p_posLine)
-        If paragraphNumber <> _NO_ERROR Then
-            returnErrorNumber = paragraphNumber
+        CommandNum = _EFox_PaymentIdNum(Handle, FormatDecimalToInt(p_totalValue, 3), FormatDecimalToInt(p_paymentValue, 3), p_paymentTyp, p_preLine, p_posLine)
+        If CommandNum <> _NO_ERROR Then
+            returnErrorNumber = CommandNum
             Return returnErrorNumber
         End If
         returnErrorNumber = _NO_ERROR
@@ -2070,10 +2070,10 @@ Partial Public Class FM
     ''' same rule.
     ''' </summary>
     Private Function TestOtvorenyKryt() As Boolean
-        Dim GetChoverOpen As Boolean
+        Dim JeOtvorene As Boolean
 
-        If GetCoverOpen(GetChoverOpen) = _NO_ERROR Then
-            If GetChoverOpen = True Then
+        If GetCoverOpen(JeOtvorene) = _NO_ERROR Then
+            If JeOtvorene = True Then
                 Return True
             Else
                 Return False
@@ -2084,10 +2084,10 @@ Partial Public Class FM
     End Function
 
     Private Function TestPapierChyba() As Boolean
-        Dim antiRecEmpty As Boolean
+        Dim PapierChyba As Boolean
 
-        If GetRecEmpty(antiRecEmpty) = _NO_ERROR Then
-            If antiRecEmpty = True Then
+        If GetRecEmpty(PapierChyba) = _NO_ERROR Then
+            If PapierChyba = True Then
                 Return True
             Else
                 Return False
@@ -2241,24 +2241,24 @@ Partial Public Class FM
     ''' </summary>
     Private Function PrintXZReport(ByVal pTyp As String, ByVal pPoznamka As String) As Boolean
         Dim ReturnOK As Boolean
-        Dim ReturnKasaPlatca As Boolean
+        Dim ReturnUzavierkaOK As Boolean
 
         If PrintXZReport(pTyp) = _NO_ERROR Then ReturnOK = True
 
         If ReturnOK Then
             Select Case pTyp
                 Case "X"
-                    ReturnKasaPlatca = True
+                    ReturnUzavierkaOK = True
                 Case "Z"
-                    ReturnKasaPlatca = (Not DayOpened())
+                    ReturnUzavierkaOK = (Not DayOpened())
             End Select
         End If
 
-        If ReturnKasaPlatca And String.IsNullOrEmpty(pPoznamka) = False Then
+        If ReturnUzavierkaOK And String.IsNullOrEmpty(pPoznamka) = False Then
             PrintNonFiscalReceipt(pPoznamka)
         End If
 
-        Return (ReturnKasaPlatca)
+        Return (ReturnUzavierkaOK)
     End Function
 
     ''' <summary>
@@ -2616,12 +2616,12 @@ Partial Public Class FM
     ''' none of the checks in NacitajDPH accepts.
     ''' </summary>
     Private Function GetVatEntries(ByVal pKtoraDPH As Integer, ByRef pHodnotaDPH As String, ByRef pSkupina As String) As Boolean
-        Dim ReturnFloat As Decimal
+        Dim P_VAT_Rate As Decimal
         Dim P_VAT_Id As Byte = Convert.ToByte(pKtoraDPH)
         Dim P_VAT_Flag As Byte = 0
 
-        ReturnFloat = 0
-        If GetVatEntry(P_VAT_Id, P_VAT_Flag, ReturnFloat) <> _NO_ERROR Then
+        P_VAT_Rate = 0
+        If GetVatEntry(P_VAT_Id, P_VAT_Flag, P_VAT_Rate) <> _NO_ERROR Then
             Return False
         End If
 
@@ -2640,7 +2640,7 @@ Partial Public Class FM
                 pSkupina = String.Empty
         End Select
 
-        pHodnotaDPH = ReturnFloat.ToString
+        pHodnotaDPH = P_VAT_Rate.ToString
 
         Return True
     End Function
@@ -3306,7 +3306,7 @@ Partial Public Class FM
     ''' </summary>
     Public Function Inicializacia() As Boolean
         Splash.Text($"Štart {Nazov}", 0)
-        Dim FiberChDuState As Integer
+        Dim StavTlaciarne As Integer
 
         ' A failure to switch off power saving is ignored.
         Try
@@ -3325,7 +3325,7 @@ Partial Public Class FM
         _OK = True
 
         Splash.Text("Načítanie stavu tlačiarne", 0)
-        If GetFiscalPrinterState(FiberChDuState) <> _NO_ERROR Then
+        If GetFiscalPrinterState(StavTlaciarne) <> _NO_ERROR Then
             MBx($"Nepodarilo sa načítať stav fiškálnej tlačiarne")
             Splash.Schovat()
             Return False
@@ -3333,7 +3333,7 @@ Partial Public Class FM
 
         ' State 4 means a receipt is being finished, so it is ended. State 1 needs nothing. Every
         ' other state is reset.
-        Select Case FiberChDuState
+        Select Case StavTlaciarne
             Case 4 'FP_PS_FISCAL_RECEIPT_ENDING
                 EndFiscalReceipt()
             Case 6 'FP_PS_REPORT
@@ -3551,7 +3551,7 @@ Partial Public Class FM
 
         End If
 
-        If CashDraverOpen(pCisloZasuvky) = _NO_ERROR Then
+        If CashDrawerOpen(pCisloZasuvky) = _NO_ERROR Then
 
             tmpData = True
 
@@ -3793,7 +3793,7 @@ Partial Public Class FM
 
         NacitajBuduce_ParagonCislo_CisloDU()
         hodnotaVPamätiPocetPredaj1 = ZaDenPocetDokladov()
-        CashDraverOpen(1)
+        CashDrawerOpen(1)
 
         ' FormatProfile is sent only for a design other than the default 3.
         If Paragon_Design <> 3 Then
@@ -4112,7 +4112,7 @@ Partial Public Class FM
     ''' </summary>
     Public Function ZasuvkaVklad(ByVal pSuma As Double, ByVal pPoznamka As String) As Boolean
 
-        Dim resultasString As String = String.Empty
+        Dim ReturnStr As String = String.Empty
 
         If OK = False Then Return False
         If pSuma <= 0 Then
@@ -4122,8 +4122,8 @@ Partial Public Class FM
 
         If TestTlaciarnePredTlacou() = False Then Return False
 
-        If GetProperty("PrinterState", resultasString) = _NO_ERROR Then
-            If resultasString = "1" Then
+        If GetProperty("PrinterState", ReturnStr) = _NO_ERROR Then
+            If ReturnStr = "1" Then
                 ' OK
             Else
                 ResetFiscalPrinter()
@@ -4132,7 +4132,7 @@ Partial Public Class FM
 
         NacitajBuduce_ParagonCislo_CisloDU()
 
-        CashDraverOpen(1)
+        CashDrawerOpen(1)
         Return (Cash(VratUnikatneID16(), Convert.ToDecimal(pSuma), pPoznamka, False) = _NO_ERROR)
 
     End Function
@@ -4142,7 +4142,7 @@ Partial Public Class FM
     ''' </summary>
     Public Function ZasuvkaVyber(ByVal pSuma As Double, ByVal pPoznamka As String) As Boolean
 
-        Dim resultasString As String = String.Empty
+        Dim ReturnStr As String = String.Empty
 
         If OK = False Then Return False
         If pSuma <= 0 Then
@@ -4152,8 +4152,8 @@ Partial Public Class FM
 
         If TestTlaciarnePredTlacou() = False Then Return False
 
-        If GetProperty("PrinterState", resultasString) = _NO_ERROR Then
-            If resultasString = "1" Then
+        If GetProperty("PrinterState", ReturnStr) = _NO_ERROR Then
+            If ReturnStr = "1" Then
                 ' OK
             Else
                 ResetFiscalPrinter()
@@ -4163,7 +4163,7 @@ Partial Public Class FM
 
         NacitajBuduce_ParagonCislo_CisloDU()
 
-        CashDraverOpen(1)
+        CashDrawerOpen(1)
 
         Return (Cash(VratUnikatneID16(), Convert.ToDecimal(pSuma), pPoznamka, True) = _NO_ERROR)
 
@@ -4216,7 +4216,7 @@ Partial Public Class FM
     ''' </summary>
     Public Function PlatcaDane() As Boolean
 
-        Dim resultasString As String = ""
+        Dim ReturnStr As String = ""
 
         Dim tmpData As Boolean
 
@@ -4224,9 +4224,9 @@ Partial Public Class FM
 
         tmpData = True
 
-        If GetProperty("VatSummaryPrinting", resultasString) = _NO_ERROR Then
+        If GetProperty("VatSummaryPrinting", ReturnStr) = _NO_ERROR Then
 
-            If resultasString = "0" Then
+            If ReturnStr = "0" Then
 
                 tmpData = False
 
@@ -4560,7 +4560,7 @@ Partial Public Class FM
         End If
 
         NacitajBuduce_ParagonCislo_CisloDU()
-        CashDraverOpen(1)
+        CashDrawerOpen(1)
 
         tmpData = PrintInvoice(False, ParagonUhradaFa_ID, pTextUhrady, pSuma, pPoznamka)
         If Not tmpData Then TlaceneLogoVypnut()
@@ -4712,7 +4712,7 @@ Partial Public Class FM
         End If
 
         NacitajBuduce_ParagonCislo_CisloDU()
-        CashDraverOpen(1)
+        CashDrawerOpen(1)
         Dim Result = PrintInvoice(True, UhradaFaMulti.ID, UhradaFaMulti.Obsah(0).Text, UhradaFaMulti.SumaCelkom, p_Pata)
         If Not Result Then TlaceneLogoVypnut()
         If TestPapierSkoroChyba() Then MBv(ChybaSkoroPapier)
@@ -5113,7 +5113,7 @@ Partial Public Class FM
     ''' </summary>
     Private Function PrintReport(ByVal pDatumCasOd As Date, ByVal pDatumCasDo As Date, ByVal pPodrobna As Boolean, ByVal pPoznamka As String) As Boolean
         Dim p_Result As Boolean = True
-        Dim returnKasaPlatca As Boolean = True
+        Dim returnPoznamkaOK As Boolean = True
         Dim printoutType As Integer
 
         Dim p_StartPoint As String = Format(pDatumCasOd, "ddMMyyyy") & "0000"
@@ -5134,10 +5134,10 @@ Partial Public Class FM
         End If
 
         If p_Result And String.IsNullOrEmpty(pPoznamka) = False Then
-            returnKasaPlatca = PrintNonFiscalReceipt(pPoznamka)
+            returnPoznamkaOK = PrintNonFiscalReceipt(pPoznamka)
         End If
 
-        Return (p_Result And returnKasaPlatca)
+        Return (p_Result And returnPoznamkaOK)
     End Function
 
     Private Function GetFiscalState(ByRef pDeviceFiscalState As Integer) As Integer
@@ -5165,9 +5165,9 @@ Partial Public Class FM
     ''' rounding rules as PrintFiscalReceipt. Any failing step shows the error and returns False.
     ''' </summary>
     Private Function PrintInvoice(p_Multi As Boolean, p_Id As String, p_TextUhrady As String, p_Suma As Double, p_Poznamka As String) As Boolean
-        Dim POS As Integer
+        Dim iResult As Integer
 
-        Dim VAT_A As Decimal = 1 '100% základ
+        Dim Mnozstvo As Decimal = 1 '100% základ
         Dim VAT_Group As Integer = 5
 
         If p_Multi AndAlso UhradaFaMulti.Platidla.Pouzite Then
@@ -5180,28 +5180,28 @@ Partial Public Class FM
 
         TlaceneLogoZapnut()
 
-        POS = BeginFiscal(p_Id, eDokladTyp.UhradaFa)
+        iResult = BeginFiscal(p_Id, eDokladTyp.UhradaFa)
 
-        If POS <> _NO_ERROR Then
-            ZobrazLastError("BeginFiscal", POS)
+        If iResult <> _NO_ERROR Then
+            ZobrazLastError("BeginFiscal", iResult)
             Return False
         End If
 
-        Dim cislo3 As Integer
+        Dim TypPolozky As Integer
 
         ' The sign selects the item type, and the amount is always sent positive: -25.50 prints
         ' 25.50 as item type 3.
         If p_Suma >= 0 Then
-            cislo3 = 1
+            TypPolozky = 1
         Else
-            cislo3 = 3
+            TypPolozky = 3
         End If
 
         Dim tmpSuma As Decimal = Math.Abs(p_Suma)
         Dim tmpSuma2 As Decimal = tmpSuma
-        POS = SaleItem(cislo3, p_TextUhrady, tmpSuma2, VAT_A, VAT_Group, tmpSuma, String.Empty, String.Empty)
-        If POS <> _NO_ERROR Then
-            ZobrazLastError("SaleItem-FA", POS)
+        iResult = SaleItem(TypPolozky, p_TextUhrady, tmpSuma2, Mnozstvo, VAT_Group, tmpSuma, String.Empty, String.Empty)
+        If iResult <> _NO_ERROR Then
+            ZobrazLastError("SaleItem-FA", iResult)
             Return False
         End If
 
@@ -5210,31 +5210,31 @@ Partial Public Class FM
         If JeZaokruhlovanieNaPatCentov Then
             If p_Multi AndAlso UhradaFaMulti.Platidla.Pouzite Then
                 ' skontrolovaný súčet z platidiel
-                For Each s1 In UhradaFaMulti.Platidla.Zoznam
-                    POS = Payment(UhradaFaMulti.SumaCelkom, s1.CiastkaNaPatCentov, s1.Typ, "", "")
-                    If POS <> _NO_ERROR Then
-                        ZobrazLastError("Payment cyklus", POS)
+                For Each plat In UhradaFaMulti.Platidla.Zoznam
+                    iResult = Payment(UhradaFaMulti.SumaCelkom, plat.CiastkaNaPatCentov, plat.Typ, "", "")
+                    If iResult <> _NO_ERROR Then
+                        ZobrazLastError("Payment cyklus", iResult)
                         Return False
                     End If
                 Next
             Else
-                POS = Payment(p_Suma, RoundNaPatCentov(p_Suma), 1, "", "")
-                If POS <> _NO_ERROR Then
-                    ZobrazLastError("Payment", POS)
+                iResult = Payment(p_Suma, RoundNaPatCentov(p_Suma), 1, "", "")
+                If iResult <> _NO_ERROR Then
+                    ZobrazLastError("Payment", iResult)
                     Return False
                 End If
             End If
         Else
-            POS = Payment(p_Suma, p_Suma, 1, "", "")
-            If POS <> _NO_ERROR Then
-                ZobrazLastError("Payment", POS)
+            iResult = Payment(p_Suma, p_Suma, 1, "", "")
+            If iResult <> _NO_ERROR Then
+                ZobrazLastError("Payment", iResult)
                 Return False
             End If
         End If
 
-        POS = EndFiscalReceipt()
-        If POS <> _NO_ERROR Then
-            ZobrazLastError("EndFiscalReceipt", POS)
+        iResult = EndFiscalReceipt()
+        If iResult <> _NO_ERROR Then
+            ZobrazLastError("EndFiscalReceipt", iResult)
             Return False
         End If
 
@@ -5249,7 +5249,7 @@ Partial Public Class FM
     ''' returned unchanged; a description line that fails to print returns _ERROR.
     ''' </summary>
     Private Function Cash(ByVal pTransactionId As String, ByVal pSuma As Decimal, ByVal pPopis As String, ByVal pVyber As Boolean) As Integer
-        Dim POS As Integer
+        Dim iResult As Integer
 
         Dim ReturnStr As String = String.Empty
         Dim CommandNum As Integer
@@ -5257,14 +5257,14 @@ Partial Public Class FM
         TlaceneLogoZapnut()
 
         If Not pVyber Then
-            POS = BeginFiscal(pTransactionId, eDokladTyp.Vklad)
+            iResult = BeginFiscal(pTransactionId, eDokladTyp.Vklad)
         Else
-            POS = BeginFiscal(pTransactionId, eDokladTyp.Vyber)
+            iResult = BeginFiscal(pTransactionId, eDokladTyp.Vyber)
         End If
 
-        If POS <> _NO_ERROR Then
-            ZobrazLastError("BeginFiscal-Cash", POS)
-            Return POS
+        If iResult <> _NO_ERROR Then
+            ZobrazLastError("BeginFiscal-Cash", iResult)
+            Return iResult
         End If
 
         CommandNum = SendCommand("printRecCash", FormatDecimalToString(pSuma) & CONST_Command_HT & "1", ReturnStr)
@@ -5275,10 +5275,10 @@ Partial Public Class FM
 
         If PridajTextoveRiadky(pPopis) = False Then Return _ERROR
 
-        POS = EndFiscalReceipt()
-        If POS <> _NO_ERROR Then
-            ZobrazLastError("EndFiscalReceipt", POS)
-            Return POS
+        iResult = EndFiscalReceipt()
+        If iResult <> _NO_ERROR Then
+            ZobrazLastError("EndFiscalReceipt", iResult)
+            Return iResult
         End If
 
         TlaceneLogoVypnut()
