@@ -1620,7 +1620,6 @@ Partial Public Class FM
     ''' truncated to three decimals, e.g. 1.2345 is sent as 1234.
     ''' </summary>
     Private Function SaleItem(ByVal p_type As Integer, ByVal p_itemName As String, ByVal p_price As Decimal, ByVal p_quantity As Decimal, ByVal p_vatId As Integer, ByVal p_unitPrice As Decimal, ByVal p_unitName As String, ByVal p_Referencia As String) As Integer
-        Dim returnErrorNumber As Integer
         Dim CommandNum As Integer
         Dim p_flagSpecialRegulation As Integer = -1
 
@@ -1628,12 +1627,10 @@ Partial Public Class FM
 
         CommandNum = _EFox_SaleItemNum(Handle, p_type, p_itemName, FormatDecimalToInt(p_price, 3), FormatDecimalToInt(p_quantity, 3), p_vatId, p_flagSpecialRegulation, FormatDecimalToInt(p_unitPrice, 3), p_unitName, p_Referencia, String.Empty, String.Empty)
         If CommandNum <> _NO_ERROR Then
-            returnErrorNumber = CommandNum
-            Return returnErrorNumber
+            Return CommandNum
         End If
 
-        returnErrorNumber = _NO_ERROR
-        Return returnErrorNumber
+        Return _NO_ERROR
     End Function
 
     ''' <summary>
@@ -1641,7 +1638,6 @@ Partial Public Class FM
     ''' discounts and negative items, and 2 for surcharges.
     ''' </summary>
     Private Function ItemAdjust(ByVal p_type As Integer, ByVal p_description As String, ByVal p_value As Decimal, ByVal p_vatId As Integer) As Integer
-        Dim returnErrorNumber As Integer
         Dim CommandNum As Integer
         Dim p_flagSpecialRegulation As Integer = -1
 
@@ -1650,12 +1646,10 @@ Partial Public Class FM
         CommandNum = _EFox_ItemAdjustNum(Handle, p_type, p_description, FormatDecimalToInt(p_value, 3), p_vatId, p_flagSpecialRegulation, String.Empty, String.Empty)
 
         If CommandNum <> _NO_ERROR Then
-            returnErrorNumber = CommandNum
-            Return returnErrorNumber
+            Return CommandNum
         End If
 
-        returnErrorNumber = _NO_ERROR
-        Return returnErrorNumber
+        Return _NO_ERROR
     End Function
 
     Private Function PrintRecMessage(ByVal pMsgType As Integer, ByVal pMessage As String) As Integer
@@ -1675,16 +1669,13 @@ Partial Public Class FM
     ''' entry 1 is registered as cash by PaymentsRegistration.
     ''' </summary>
     Private Function Payment(ByVal p_totalValue As Decimal, ByVal p_paymentValue As Decimal, ByVal p_paymentTyp As Integer, ByVal p_preLine As String, ByVal p_posLine As String) As Integer
-        Dim returnErrorNumber As Integer
         Dim CommandNum As Integer
 
         CommandNum = _EFox_PaymentIdNum(Handle, FormatDecimalToInt(p_totalValue, 3), FormatDecimalToInt(p_paymentValue, 3), p_paymentTyp, p_preLine, p_posLine)
         If CommandNum <> _NO_ERROR Then
-            returnErrorNumber = CommandNum
-            Return returnErrorNumber
+            Return CommandNum
         End If
-        returnErrorNumber = _NO_ERROR
-        Return returnErrorNumber
+        Return _NO_ERROR
     End Function
 
     ''' <summary>
@@ -5198,8 +5189,7 @@ Partial Public Class FM
         End If
 
         Dim tmpSuma As Decimal = Math.Abs(p_Suma)
-        Dim tmpSuma2 As Decimal = tmpSuma
-        iResult = SaleItem(TypPolozky, p_TextUhrady, tmpSuma2, Mnozstvo, VAT_Group, tmpSuma, String.Empty, String.Empty)
+        iResult = SaleItem(TypPolozky, p_TextUhrady, tmpSuma, Mnozstvo, VAT_Group, tmpSuma, String.Empty, String.Empty)
         If iResult <> _NO_ERROR Then
             ZobrazLastError("SaleItem-FA", iResult)
             Return False

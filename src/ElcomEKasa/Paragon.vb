@@ -462,7 +462,6 @@ Namespace ElcomEKasa
         Public Sub New(ByVal ID As String, ByVal Fiscal As FM)
             Me._ID = ID
             Me._fisc = Fiscal
-            Me._Obsah = Nothing
             Me._Obsah = New List(Of Paragon.Polozka)
         End Sub
 
@@ -590,7 +589,6 @@ Namespace ElcomEKasa
             End Try
             If ErrCitaj Then Return False
             ' príprava naplnenia objektov
-            Me._Obsah = Nothing
             ' The old list is replaced by a new one, not cleared. References to the previous Obsah
             ' list held elsewhere do not see the loaded items.
             Me._Obsah = New List(Of Paragon.Polozka)

@@ -125,7 +125,6 @@ Public Class Platidla
         _Vydavok = Nothing
         _Zostava = Nothing
 
-        Dim _SumaHotovostNormalna = (Zoznam.Where(Function(pl) (pl.Typ = eTypPlatidla.Hotovost AndAlso pl.Druh = eDruhPlatidla.Normalna)).Select(Function(pl) pl.Ciastka).Sum())
         Dim _SumaHotovostNormalnaNaPatCentov = (Zoznam.Where(Function(pl) (pl.Typ = eTypPlatidla.Hotovost AndAlso pl.Druh = eDruhPlatidla.Normalna)).Select(Function(pl) pl.CiastkaNaPatCentov).Sum())
         Dim _SumaIneNormalny = (Zoznam.Where(Function(pl) (pl.Typ <> eTypPlatidla.Hotovost)).Select(Function(pl) pl.Ciastka).Sum())
 
@@ -159,7 +158,7 @@ Public Class Platidla
 
         ' Nothing can be added before Inicializacia.
         If Not (BolaInicializacia) Then Return False
-        If pCiastka = New Decimal Then Return False
+        If pCiastka = 0 Then Return False
 
         If pTyp = eTypPlatidla.Hotovost Then
             ' Only one cash entry of either kind is allowed, so PridatHotovost and PridatVydavok
