@@ -338,17 +338,9 @@ Namespace ElcomEKasa
                                 Me._SumaCelkom_C -= Polozka.Cena
                         End Select
 
-                    Case "0"
-                        Select Case Polozka.Typ
-                            Case ePolozkaTyp.Normalna, ePolozkaTyp.Prirazka
-                                Me._SumaCelkom_0 += Polozka.Cena
-                            Case Else
-                                Me._SumaCelkom_0 -= Polozka.Cena
-                        End Select
-
                     ' Rate code "4" (returnable packaging) counts in the zero-rate total by the
                     ' same rule as "0". Codes other than A, B, C, 0 and 4 contribute to no total.
-                    Case "4"
+                    Case "0", "4"
                         Select Case Polozka.Typ
                             Case ePolozkaTyp.Normalna, ePolozkaTyp.Prirazka
                                 Me._SumaCelkom_0 += Polozka.Cena
