@@ -4079,7 +4079,6 @@ Partial Public Class FM
                 tmpData = True
             Else
                 tmpData = False
-                TreningovyRezimZapnuty = bolZapnuty
             End If
 
         Else
@@ -4088,10 +4087,11 @@ Partial Public Class FM
                 tmpData = True
             Else
                 tmpData = False
-                TreningovyRezimZapnuty = bolZapnuty
             End If
 
         End If
+
+        If Not tmpData Then TreningovyRezimZapnuty = bolZapnuty
 
         Return tmpData
 
